@@ -20,8 +20,8 @@ Public Class Form1
         ' Disabled first so the start routine runs once.
         tmr_Start.Enabled = False
         msg("---START CONTROLLER PROGRAM---" & vbCrLf)
-        ppdrv.registerCAEinterface("192.168.56.1", 8000)                        'identify which drivers and port to look for
-        ppdrv.registerIOinterface("192.168.56.1", 12000)
+        ppdrv.registerCAEinterface(My.Settings.DriverAddress, 8000)                        'identify which drivers and port to look for
+        ppdrv.registerIOinterface(My.Settings.DriverAddress, 12000)
         ' Exact string match: any other status combination counts as a failed connection.
         If ppdrv.connectinterfaces(True, True, False) = "CAE:OK,IO:OK,MON:NA" Then              'make connection to both drivers
             msg("---CONTROLLER PROGRAM CONNECTED TO PPDS DRIVER---" & vbCrLf)

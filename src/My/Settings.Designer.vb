@@ -43,6 +43,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("192.168.56.1")> _
+        Public ReadOnly Property DriverAddress() As String
+            Get
+                Return CType(Me("DriverAddress"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
