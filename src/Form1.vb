@@ -132,14 +132,13 @@ Public Class Form1
         Dim ipval As Byte
         If conPIS.IOIF.getinputflag Then     'Serial input received from i/o driver
             input = conPIS.IOIF.getinputdata
-            ' Expects input of at least 7 characters: character 1 must be "6" and character 3 must
-            ' be "4", or the message is ignored.
-            If input.Substring(1, 1) = "6" Then
+            ' Expects input of at least 7 characters: character 1 must be "6", character 3 must
+            ' be "4" and characters 5-6 hex, or the message is ignored.
+            If input.Length >= 7 AndAlso input.Substring(1, 1) = "6" Then
                 ' Characters 5-6 are a two-digit hex lever value, so it always fits the 0-255
                 ' range of ipval.
                 Dim ipcmd As String = input.Substring(5, 2)
-                If input.Substring(3, 1) = "4" Then
-                    ipval = Convert.ToInt32(ipcmd, 16)
+                If input.Substring(3, 1) = "4" AndAlso Byte.TryParse(ipcmd, Globalization.NumberStyles.AllowHexSpecifier, Nothing, ipval) Then
                     ' Values 119-137 are a dead band shown as neutral, so small lever offsets
                     ' around centre give 000%.
                     If ipval > 118 And ipval < 138 Then     'effect torque 0 when button not pressed 

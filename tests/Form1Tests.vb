@@ -103,6 +103,13 @@ Public Class Form1Tests
         Using driver As New StandIn()
             Dim form As Form1 = Started()
             WaitForLog(form, "---WORKING LOOP ACTIVATED---")
+            'messages too short or not hex, as they reach the working loop from the IO interface, are ignored
+            Dim io As PPDCommThread = CType(GetType(Form1).GetField("conPIS", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), PPDSInterfaces).IOIF
+            Dim received As Queue(Of String) = GetType(PPDCommThread).GetField("inputlines", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(io)
+            SyncLock received
+                received.Enqueue("a6" & vbCrLf)
+                received.Enqueue("a6b4dZZ" & vbCrLf)
+            End SyncLock
             For Each lever As String() In {New String() {"3B", "FWD", "050%"}, New String() {"80", "NEU", "000%"}, New String() {"C4", "BWD", "050%"}}
                 Dim motor As String = "IO a3b1d" & lever(0) & ": card 3 channel 1 output 0x" & lever(0)
                 Dim before As Integer = driver.Output.Length
