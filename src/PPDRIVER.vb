@@ -15,14 +15,13 @@ Public Class PPDRIVER
         ioport = port
     End Sub
     Public Function connectinterfaces(ByVal cae As Boolean, ByVal io As Boolean, ByVal mon As Boolean) As String
-        'report each interface as NA (not asked), OK (connected) or ERR (unregistered or refused)
+        'report each interface as NA (not asked), OK (connected) or ERR (refused)
         Return "CAE:" & connect(interfaces.CAEIF, cae, caeaddress, caeport) & _
                ",IO:" & connect(interfaces.IOIF, io, ioaddress, ioport) & _
                ",MON:" & connect(interfaces.MONIF, mon, Nothing, 0)
     End Function
     Private Function connect(ByRef commif As PPDCommThread, ByVal asked As Boolean, ByVal address As String, ByVal port As Integer) As String
         If Not asked Then Return "NA"
-        If address Is Nothing Then Return "ERR"
         Try
             commif = New PPDCommThread(address, port)
             Return "OK"

@@ -6,8 +6,6 @@ Module Program
         Public Msr0 As Byte
         Public Anmask As Byte
         Public Poll As Boolean
-        Public Inputs As New Dictionary(Of Integer, Byte)
-        Public Outputs As New Dictionary(Of Integer, Byte)
     End Class
 
     ReadOnly cards As New Dictionary(Of Integer, Card)
@@ -109,7 +107,6 @@ Module Program
     Function Output(ByVal line As String) As String
         Dim card As Card = Nothing, channel As Integer, value As Byte
         If Parse(line, card, channel, value) Then
-            card.Outputs(channel) = value
             Console.WriteLine("IO " & line & ": card " & line.Substring(1, 1) & " channel " & channel & " output " & Hex2(value))
         Else
             Console.WriteLine("IO " & line & ": ignored")
@@ -124,7 +121,6 @@ Module Program
             Console.WriteLine("LEVER " & line & ": ignored")
             Return
         End If
-        card.Inputs(channel) = value
         Dim writer As StreamWriter = io
         If polling And card.Poll And (card.Anmask And (1 << channel)) <> 0 And writer IsNot Nothing Then
             writer.WriteLine(line)
