@@ -68,8 +68,8 @@ Public Class Form1
     End Sub
     Private Function Preconditions()
         Dim rtn As String
-        Dim err1 As Boolean = True
-        Dim err2 As Boolean = True
+        Dim cardsOK As Boolean = True
+        Dim preconditionsOK As Boolean = True
 
         msg("---SET PRECONDITIONS---" & vbCrLf)
         rtn = CAECommand("GETMSR0:3", "MSR0:0x3:0x0A")
@@ -79,26 +79,26 @@ Public Class Form1
             rtn = CAECommand("SETMSR0:3=0A", "MPS:0x3:MSR0:0x0A")
             If Not rtn.IndexOf("ANSWER WRONG") = -1 Then
                 msg("---SOMETHING WRONG WITH DC MOTOR CONTROLLER CARD---" & vbCrLf)
-                err1 = False
+                cardsOK = False
             End If
         Else
             msg("   MSR0 OK" & vbCrLf)
         End If
-        ' err1 stays True while checks pass; a failed card skips the remaining setup.
-        If err1 = True Then
+        ' cardsOK stays True while checks pass; a failed card skips the remaining setup.
+        If cardsOK = True Then
             rtn = CAECommand("GETANMASK:6", "AMV:0x6:0x10")
             If Not rtn.IndexOf("ANSWER WRONG") = -1 Then
                 msg("   ANMASK NEED CORRECTION" & vbCrLf)
                 rtn = CAECommand("SETANMASK:6=10", "AMS:0x6:0x10")
                 If Not rtn.IndexOf("ANSWER WRONG") = -1 Then
                     msg("---SOMETHING WRONG WITH ANALOGUE INPUT CARD---" & vbCrLf)
-                    err1 = False
+                    cardsOK = False
                 End If
             Else
                 msg("   ANMASK OK" & vbCrLf)
             End If
         End If
-        If err1 = True Then
+        If cardsOK = True Then
             msg("   SWITCH POLL ON" & vbCrLf)
             CAECommand("POLLON:6", ">")
             CAECommand("ENABLEPOLL", ">")
@@ -108,11 +108,11 @@ Public Class Form1
             msg("   DCM CH0 NEUTRAL OK" & vbCrLf)
         Else
             msg("---WORKING LOOP CANNOT ACTIVATE---" & vbCrLf)
-            err2 = False
+            preconditionsOK = False
         End If
 
         ' Returns True only when both cards were verified or corrected.
-        Return err2
+        Return preconditionsOK
     End Function
     Private Sub Postconditions()
         If DriverOK = True Then
