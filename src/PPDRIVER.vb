@@ -36,6 +36,5 @@ Public Class PPDRIVER
         For Each commif As PPDCommThread In New PPDCommThread() {interfaces.CAEIF, interfaces.IOIF, interfaces.MONIF}
             If commif IsNot Nothing Then commif.close()
         Next
-        interfaces = New PPDSInterfaces
     End Sub
 End Class
